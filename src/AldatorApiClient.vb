@@ -51,7 +51,7 @@ Public Class AldatorApiClient
 
     Public ReadOnly Property NtsContexto As String
         Get
-            Using s As Security.Cryptography.SHA256 = Security.Cryptography.SHA256.Create()
+            Using s As System.Security.Cryptography.SHA256 = System.Security.Cryptography.SHA256.Create()
                 ' SHA-256 over NtsUrl, a line feed and the key, giving 64 uppercase hex digits. It
                 ' changes whenever either the base URL or the key changes.
                 Return BitConverter.ToString(s.ComputeHash(Encoding.UTF8.GetBytes(NtsUrl & Chr(10) & _apiKey))).Replace("-", "")
