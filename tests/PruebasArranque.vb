@@ -3,11 +3,19 @@
 Public Class PruebasArranque
 
     <Test>
-    Public Sub FrmPrincipal_SeCreaComoEnMain()
+    Public Sub FrmPrincipal_ArrancaYListaLosViajesDeEjemplo()
+        ' Como start.sh: un fichero vacío en la ruta configurada.
+        Dim ruta = System.Configuration.ConfigurationManager.AppSettings("AccessDbPath")
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(ruta))
+        IO.File.WriteAllBytes(ruta, New Byte() {})
         Using f As New FrmPrincipal()
-            Assert.AreEqual("FORMATO NTS alternativo", f.btnNts.Text)
-            Assert.IsNotNull(f.btnNuevo.Image)
-            Assert.AreEqual(8, f.dgv.Columns.Count)
+            f.Show()
+            Assert.AreEqual(2, f.dgv.Rows.Count)
+            Assert.AreEqual("Harinas Leonesas SL", f.dgv.Rows(1).Cells(1).Value)
+            Assert.AreEqual("[2 tramos] León → Salamanca", f.dgv.Rows(1).Cells(2).Value)
+            Assert.AreEqual("(futuro)", f.dgv.Rows(0).Cells(3).Value)
+            Assert.AreEqual("Habitual", f.dgv.Rows(0).Cells(7).Value)
+            StringAssert.StartsWith("BD: " & ruta & "   |   Origen: APP_ESCRITORIO_ACCESS", f.lblEstado.Text)
         End Using
     End Sub
 
