@@ -105,7 +105,8 @@ Public Class FrmEnvio
 
     Private Sub dgvTramos_SelectionChanged(sender As Object, e As EventArgs) _
         Handles dgvTramos.SelectionChanged
-        If _cargando Then Exit Sub
+        ' Mono vacía la selección al cerrar (Dispose): la rejilla de mercancías ya no se vuelve a enlazar.
+        If _cargando OrElse Disposing Then Exit Sub
         MostrarLineasSeleccionadas()
     End Sub
 
