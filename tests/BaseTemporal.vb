@@ -10,6 +10,25 @@ Module BaseTemporal
         Return db
     End Function
 
+    ''' <summary>
+    ''' FrmPrincipal mostrado como en Main, sobre la base vacía de App.config (AccessDbPath); con url,
+    ''' la Config apunta antes a ese servicio.
+    ''' </summary>
+    Function Principal(Optional url As String = Nothing, Optional clave As String = Nothing) As FrmPrincipal
+        Dim ruta = System.Configuration.ConfigurationManager.AppSettings("AccessDbPath")
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(ruta))
+        IO.File.WriteAllBytes(ruta, New Byte() {})
+        If url IsNot Nothing Then
+            Dim db As New AccesoAccess(ruta)
+            db.AsegurarBaseDatos()
+            db.SetConfig("ApiBaseUrl", url)
+            db.SetConfig("ApiKey", clave)
+        End If
+        Dim f As New FrmPrincipal()
+        f.Show()
+        Return f
+    End Function
+
     ''' <summary>Un viaje con fecha de dos tramos, con una mercancía en cada uno.</summary>
     Function ViajeDosTramos() As Envio
         Dim env As New Envio() With {.CargadorNombre = "Cargas Prueba SL", .TransportistaNombre = "Transportes Prueba", .FechaTransporte = Date.Today}

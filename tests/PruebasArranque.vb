@@ -4,12 +4,8 @@ Public Class PruebasArranque
 
     <Test>
     Public Sub FrmPrincipal_ArrancaYListaLosViajesDeEjemplo()
-        ' Como start.sh: un fichero vacío en la ruta configurada.
         Dim ruta = System.Configuration.ConfigurationManager.AppSettings("AccessDbPath")
-        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(ruta))
-        IO.File.WriteAllBytes(ruta, New Byte() {})
-        Using f As New FrmPrincipal()
-            f.Show()
+        Using f = BaseTemporal.Principal()
             Assert.AreEqual(2, f.dgv.Rows.Count)
             Assert.AreEqual("Harinas Leonesas SL", f.dgv.Rows(1).Cells(1).Value)
             Assert.AreEqual("[2 tramos] León → Salamanca", f.dgv.Rows(1).Cells(2).Value)
