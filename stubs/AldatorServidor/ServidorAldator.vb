@@ -6,7 +6,7 @@ Imports System.Net
 Imports System.Text
 Imports System.Web.Script.Serialization
 
-Public Class ServidorAldator
+Partial Public Class ServidorAldator
 
     Private ReadOnly _escucha As New HttpListener()
     Private ReadOnly _clave As String
@@ -44,16 +44,21 @@ Public Class ServidorAldator
         ' Las direcciones que se devuelven usan el mismo host y puerto al que llegó la petición.
         Dim raiz = peticion.Url.GetLeftPart(UriPartial.Authority) & "/"
 
-        ' Página pública del documento y enlace de edición del transportista: no llevan clave.
+        ' Página pública del documento, enlace de edición del transportista y página del documento
+        ' NTS: no llevan clave.
         If fichero = "documento.php" OrElse fichero = "edicion.php" Then
             Dim docPublico = _documentos.FirstOrDefault(Function(d) d.Token = q("token"))
-            If docPublico Is Nothing Then EnviarBytes(ctx, 404, "text/plain; charset=utf-8", Encoding.UTF8.GetBytes("Documento no encontrado.")) : Return
-            Dim html = "<html><body><pre>" & WebUtility.HtmlEncode(String.Join(vbLf, LineasDocumento(docPublico))) & "</pre></body></html>"
-            EnviarBytes(ctx, 200, "text/html; charset=utf-8", Encoding.UTF8.GetBytes(html))
+            EnviarPagina(ctx, If(docPublico Is Nothing, Nothing, String.Join(vbLf, LineasDocumento(docPublico))))
+            Return
+        End If
+        If fichero = "nts.php" Then
+            Dim nts = _documentosNts.FirstOrDefault(Function(d) d.Id = q("id"))
+            EnviarPagina(ctx, If(nts Is Nothing, Nothing, nts.Cuerpo))
             Return
         End If
 
         If peticion.Headers("X-Api-Key") <> _clave Then
+            If fichero = "api_nts.php" Then EnviarJson(ctx, 401, ErrorNts("X-Api-Key", "Clave API no valida.")) : Return
             EnviarJson(ctx, 401, Fallo("Clave API no válida.")) : Return
         End If
 
@@ -89,6 +94,8 @@ Public Class ServidorAldator
                 End If
             Case "api_versiones.php"
                 Versiones(ctx, Buscar(q("id")), q("version"), raiz)
+            Case "api_nts.php"
+                RecibirNts(ctx, raiz)
             Case Else
                 EnviarJson(ctx, 404, Fallo("No existe " & fichero & "."))
         End Select
@@ -321,6 +328,12 @@ Public Class ServidorAldator
             Return DirectCast(_js.DeserializeObject(lector.ReadToEnd()), Dictionary(Of String, Object))
         End Using
     End Function
+
+    Private Shared Sub EnviarPagina(ctx As HttpListenerContext, texto As String)
+        If texto Is Nothing Then EnviarBytes(ctx, 404, "text/plain; charset=utf-8", Encoding.UTF8.GetBytes("Documento no encontrado.")) : Return
+        Dim html = "<html><body><pre>" & WebUtility.HtmlEncode(texto) & "</pre></body></html>"
+        EnviarBytes(ctx, 200, "text/html; charset=utf-8", Encoding.UTF8.GetBytes(html))
+    End Sub
 
     Private Sub EnviarJson(ctx As HttpListenerContext, estado As Integer, datos As Object)
         EnviarBytes(ctx, estado, "application/json; charset=utf-8", Encoding.UTF8.GetBytes(_js.Serialize(datos)))
