@@ -130,14 +130,12 @@ Partial Public Class ServidorAldator
     Private Function ActualizarFecha(cuerpo As Dictionary(Of String, Object), raiz As String) As Dictionary(Of String, Object)
         Dim doc = Buscar(Texto(cuerpo, "id"))
         If doc Is Nothing Then Return Fallo("No existe el documento " & Texto(cuerpo, "id") & ".")
+        ' Los datos que ya tiene, con la fecha nueva, se actualizan como un envío completo.
         Dim datos As New Dictionary(Of String, Object)(doc.Datos)
+        datos("id") = doc.Id
+        datos("modoEdicionTransportista") = doc.Modo
         datos("fechaTransporte") = Texto(cuerpo, "fechaTransporte")
-        Dim errorValidacion = Validar(datos)
-        If errorValidacion IsNot Nothing Then Return Fallo(errorValidacion)
-        doc.Datos = datos
-        doc.FechaModificacion = Date.Now
-        NuevaVersion(doc)
-        Return Describir(doc, raiz)
+        Return Actualizar(datos, raiz)
     End Function
 
     Private Function EnlaceEdicion(id As String, modo As String, raiz As String) As Dictionary(Of String, Object)
