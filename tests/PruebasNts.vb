@@ -2,9 +2,8 @@
 <TestFixture>
 Public Class PruebasNts
 
-    ''' <summary>Un viaje con su borrador NTS guardado, como lo deja FrmNts al abrirse.</summary>
-    Private Shared Function Borrador(db As AccesoAccess, env As Envio) As EstadoNts
-        Dim id = db.GuardarEnvio(env)
+    ''' <summary>El borrador NTS de un viaje guardado, como lo deja FrmNts al abrirse.</summary>
+    Private Shared Function Borrador(db As AccesoAccess, id As Integer) As EstadoNts
         Dim estado = db.ObtenerNts(id)
         estado.Cuerpo = ServicioNtsAccess.Formatear(ServicioNtsAccess.Plantilla(db.ObtenerEnvio(id)))
         db.GuardarNts(estado)
@@ -32,7 +31,7 @@ Public Class PruebasNts
     <Test>
     Public Sub Enviar_ConfirmaUnDocumentoCompleto()
         Dim db = BaseTemporal.Nueva()
-        Dim estado = Borrador(db, BaseTemporal.ViajeDosTramos())
+        Dim estado = Borrador(db, db.GuardarEnvio(BaseTemporal.ViajeDosTramos()))
         Dim r = New ServicioNtsAccess(db, ServicioPrueba.Cliente()).Enviar(estado, estado.Cuerpo)
         Assert.IsTrue(r.Ok, r.Mensaje)
         Assert.AreEqual(201, r.Http)
@@ -49,9 +48,7 @@ Public Class PruebasNts
     Public Sub Enviar_RechazoDefinitivoDesbloqueaElBorrador()
         Dim db = BaseTemporal.Nueva()
         ' El primer viaje de ejemplo no tiene transportista.
-        Dim estado = db.ObtenerNts(1)
-        estado.Cuerpo = ServicioNtsAccess.Formatear(ServicioNtsAccess.Plantilla(db.ObtenerEnvio(1)))
-        db.GuardarNts(estado)
+        Dim estado = Borrador(db, 1)
         Dim r = New ServicioNtsAccess(db, ServicioPrueba.Cliente()).Enviar(estado, estado.Cuerpo)
         Assert.AreEqual(422, r.Http)
         Assert.AreEqual("ERROR" & vbCrLf & "transportista.razonSocial: Obligatorio.", r.Mensaje)
@@ -65,7 +62,7 @@ Public Class PruebasNts
     <Test>
     Public Sub Enviar_ReintentoPendienteRepiteLaPrimeraRespuesta()
         Dim db = BaseTemporal.Nueva()
-        Dim estado = Borrador(db, BaseTemporal.ViajeDosTramos())
+        Dim estado = Borrador(db, db.GuardarEnvio(BaseTemporal.ViajeDosTramos()))
         Dim cliente = ServicioPrueba.Cliente()
         ' Un envío que llegó al servidor pero cuya respuesta se perdió: queda pendiente con su clave.
         estado.ClaveOperacion = Guid.NewGuid().ToString()
@@ -86,7 +83,7 @@ Public Class PruebasNts
     <Test>
     Public Sub PrepararSustitucion_YEnviarLaSustituta()
         Dim db = BaseTemporal.Nueva()
-        Dim estado = Borrador(db, BaseTemporal.ViajeDosTramos())
+        Dim estado = Borrador(db, db.GuardarEnvio(BaseTemporal.ViajeDosTramos()))
         Dim servicio As New ServicioNtsAccess(db, ServicioPrueba.Cliente())
         Dim original = servicio.Enviar(estado, estado.Cuerpo)
         Assert.IsTrue(original.Ok, original.Mensaje)
@@ -106,7 +103,7 @@ Public Class PruebasNts
     <Test>
     Public Sub ComprobarContexto_RechazaOtraUrlUOtraClave()
         Dim db = BaseTemporal.Nueva()
-        Dim estado = Borrador(db, BaseTemporal.ViajeDosTramos())
+        Dim estado = Borrador(db, db.GuardarEnvio(BaseTemporal.ViajeDosTramos()))
         Assert.IsTrue(New ServicioNtsAccess(db, ServicioPrueba.Cliente()).Enviar(estado, estado.Cuerpo).Ok)
         Dim otraClave As New ServicioNtsAccess(db, ServicioPrueba.Cliente("ffffffffffffffffffffffffffffffff"))
         Assert.Throws(Of InvalidOperationException)(Sub() otraClave.ComprobarContexto(db.ObtenerNts(estado.IdEnvio)))
