@@ -25,6 +25,33 @@ Public Class PruebasAldator
     End Sub
 
     <Test>
+    Public Sub AbrirPdf_DaAlEscritorioLaUrlNtsOLaDeAldator()
+        Dim salida As New IO.StringWriter()
+        Dim anterior = Console.Out
+        Console.SetOut(salida)
+        Try
+            Using f = BaseTemporal.Principal(ServicioPrueba.Url(), ServicioPrueba.ClaveApi)
+                f.dgv.CurrentCell = f.dgv.Rows(1).Cells(0)
+                f.btnCrearAldator.PerformClick()
+                f.dgv.CurrentCell = f.dgv.Rows(1).Cells(0)
+                f.btnAbrirPdf.PerformClick()
+                Dim db As New AccesoAccess(System.Configuration.ConfigurationManager.AppSettings("AccessDbPath"))
+                StringAssert.Contains("Abrir: " & db.ObtenerEnvio(CInt(f.dgv.Rows(1).Cells(0).Value)).AldatorUrl & Environment.NewLine, salida.ToString())
+
+                ' Un viaje con documento NTS confirmado abre ese documento.
+                Dim estado = PruebasNts.Borrador(db, db.GuardarEnvio(BaseTemporal.ViajeDosTramos()))
+                Assert.IsTrue(New ServicioNtsAccess(db, ServicioPrueba.Cliente()).Enviar(estado, estado.Cuerpo).Ok)
+                f.btnRefrescar.PerformClick()
+                f.dgv.CurrentCell = f.dgv.Rows(0).Cells(0)
+                f.btnAbrirPdf.PerformClick()
+                StringAssert.EndsWith("Abrir: " & db.ObtenerNts(estado.IdEnvio).UrlDocumento & Environment.NewLine, salida.ToString())
+            End Using
+        Finally
+            Console.SetOut(anterior)
+        End Try
+    End Sub
+
+    <Test>
     Public Sub Consultar_TraeTramosYMercancias()
         Dim env = ServicioPrueba.Creado(BaseTemporal.Nueva(), BaseTemporal.ViajeDosTramos())
         Dim r = ServicioPrueba.Cliente().Consultar(env.AldatorId.Value)

@@ -3,7 +3,7 @@
 Public Class PruebasNts
 
     ''' <summary>El borrador NTS de un viaje guardado, como lo deja FrmNts al abrirse.</summary>
-    Private Shared Function Borrador(db As AccesoAccess, id As Integer) As EstadoNts
+    Friend Shared Function Borrador(db As AccesoAccess, id As Integer) As EstadoNts
         Dim estado = db.ObtenerNts(id)
         estado.Cuerpo = ServicioNtsAccess.Formatear(ServicioNtsAccess.Plantilla(db.ObtenerEnvio(id)))
         db.GuardarNts(estado)
