@@ -1,6 +1,7 @@
-' Sustituto del servicio web ALDATOR para esta máquina: atiende en memoria, en 127.0.0.1, las
-' peticiones de AldatorApiClient (api.php, api_repartos.php, api_versiones.php y api_nts.php).
-' Cada respuesta se construye con lo que se le ha enviado; al cerrarse se pierde todo.
+' Sustituto del servicio web ALDATOR para esta máquina: atiende en 127.0.0.1 las peticiones de
+' AldatorApiClient (api.php, api_repartos.php, api_versiones.php y api_nts.php). Cada respuesta se
+' construye con lo que se le ha enviado; lo que guarda sobrevive a un reinicio si se le da un
+' fichero (Almacen.vb).
 Imports System.Globalization
 Imports System.Net
 Imports System.Text
@@ -13,9 +14,11 @@ Partial Public Class ServidorAldator
     Private ReadOnly _js As New JavaScriptSerializer() With {.MaxJsonLength = 4 * 1024 * 1024}
     Private ReadOnly _documentos As New List(Of DocumentoAldator)()
 
-    Public Sub New(puerto As Integer, clave As String)
+    Public Sub New(puerto As Integer, clave As String, Optional fichero As String = Nothing)
         _clave = clave
         _escucha.Prefixes.Add("http://127.0.0.1:" & puerto & "/")
+        _fichero = fichero
+        Cargar()
     End Sub
 
     ''' <summary>Empieza a escuchar y atiende las peticiones de una en una en un hilo de fondo.</summary>
@@ -44,10 +47,11 @@ Partial Public Class ServidorAldator
         ' Las direcciones que se devuelven usan el mismo host y puerto al que llegó la petición.
         Dim raiz = peticion.Url.GetLeftPart(UriPartial.Authority) & "/"
 
-        ' Página pública del documento, enlace de edición del transportista y página del documento
-        ' NTS: no llevan clave.
+        ' Página pública del documento (con version, el PDF de esa versión), enlace de edición del
+        ' transportista y página del documento NTS: no llevan clave, como los abre un navegador.
         If fichero = "documento.php" OrElse fichero = "edicion.php" Then
             Dim docPublico = _documentos.FirstOrDefault(Function(d) d.Token = q("token"))
+            If docPublico IsNot Nothing AndAlso q("version") IsNot Nothing Then Versiones(ctx, docPublico, q("version"), raiz) : Return
             EnviarPagina(ctx, If(docPublico Is Nothing, Nothing, String.Join(vbLf, LineasDocumento(docPublico))))
             Return
         End If
@@ -111,6 +115,7 @@ Partial Public Class ServidorAldator
             .Modo = Texto(cuerpo, "modoEdicionTransportista"), .FechaCreacion = Date.Now, .FechaModificacion = Date.Now}
         _documentos.Add(doc)
         If Texto(cuerpo, "fechaTransporte") <> "" Then NuevaVersion(doc)
+        Guardar()
         Return Describir(doc, raiz)
     End Function
 
@@ -123,6 +128,7 @@ Partial Public Class ServidorAldator
         doc.Modo = Texto(cuerpo, "modoEdicionTransportista")
         doc.FechaModificacion = Date.Now
         If Texto(cuerpo, "fechaTransporte") <> "" Then NuevaVersion(doc)
+        Guardar()
         Return Describir(doc, raiz)
     End Function
 
@@ -144,6 +150,7 @@ Partial Public Class ServidorAldator
         ' Un enlace nuevo lleva un token nuevo: el anterior deja de valer.
         doc.Token = Guid.NewGuid().ToString("N")
         doc.Modo = modo
+        Guardar()
         Return Describir(doc, raiz)
     End Function
 
@@ -220,7 +227,7 @@ Partial Public Class ServidorAldator
     Private Function Describir(doc As DocumentoAldator, raiz As String) As Dictionary(Of String, Object)
         Dim tramos = Lista(doc.Datos, "envios")
         Dim conVersion = doc.Versiones.Count > 0
-        Dim urlPdf = If(conVersion, UrlVersion(doc, doc.Versiones.Count, raiz), Nothing)
+        Dim urlPdf = If(conVersion, UrlPublica(doc, raiz) & "&version=" & doc.Versiones.Count, Nothing)
         Dim urlEdicion = raiz & "edicion.php?token=" & doc.Token & "&modoEdicionTransportista=" & Uri.EscapeDataString(If(doc.Modo, ""))
         Dim mercancias As New List(Of String)()
         For Each tramo As Dictionary(Of String, Object) In tramos

@@ -1,5 +1,5 @@
 ' Sustituto del servicio web ALDATOR: api_nts.php, el alta y la sustitución de documentos en
-' formato NTS, con Idempotency-Key. Se guarda en memoria, como el resto.
+' formato NTS, con Idempotency-Key. Se guarda como el resto (Almacen.vb).
 Imports System.Net
 Imports System.Text
 
@@ -25,6 +25,7 @@ Partial Public Class ServidorAldator
             Dim respuesta = ProcesarNts(cuerpo, raiz, estado)
             operacion = New OperacionNts() With {.Cuerpo = cuerpo, .Estado = estado, .Respuesta = _js.Serialize(respuesta)}
             _operacionesNts(clave) = operacion
+            Guardar()
         End If
         EnviarBytes(ctx, operacion.Estado, "application/json; charset=utf-8", Encoding.UTF8.GetBytes(operacion.Respuesta))
     End Sub
