@@ -11,11 +11,11 @@ Partial Public Class ServidorAldator
     Private Sub Cargar()
         If _fichero Is Nothing OrElse Not IO.File.Exists(_fichero) Then Return
         Dim almacen = _jsFichero.Deserialize(Of Almacen)(IO.File.ReadAllText(_fichero))
-        ' El serializador devuelve las fechas en UTC; el servicio trabaja en hora local.
         For Each doc In almacen.Documentos
             ' Las listas anidadas de los datos vuelven como ArrayList: se leen otra vez como llegaron
             ' en la petición, con Object() (ServidorAldator.Lista).
             doc.Datos = DirectCast(_js.DeserializeObject(_js.Serialize(doc.Datos)), Dictionary(Of String, Object))
+            ' El serializador devuelve las fechas en UTC; el servicio trabaja en hora local.
             doc.FechaCreacion = doc.FechaCreacion.ToLocalTime()
             doc.FechaModificacion = doc.FechaModificacion.ToLocalTime()
             If doc.FechaRegistro.HasValue Then doc.FechaRegistro = doc.FechaRegistro.Value.ToLocalTime()
