@@ -600,8 +600,9 @@ Public Class AldatorApiClient
     Private Shared Function ObtenerDblN(d As Dictionary(Of String, Object), k As String) As Double?
         If d IsNot Nothing AndAlso d.ContainsKey(k) AndAlso d(k) IsNot Nothing Then
             Dim v As Double
-            ' An unparseable value gives Nothing.
-            If Double.TryParse(d(k).ToString(), Globalization.NumberStyles.Any,
+            ' An unparseable value gives Nothing. The number is written as text in the invariant
+            ' culture, the same one it is parsed with.
+            If Double.TryParse(Convert.ToString(d(k), Globalization.CultureInfo.InvariantCulture), Globalization.NumberStyles.Any,
                                Globalization.CultureInfo.InvariantCulture, v) Then Return CType(v, Double?)
         End If
         Return CType(Nothing, Double?)

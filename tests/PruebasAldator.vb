@@ -53,8 +53,18 @@ Public Class PruebasAldator
 
     <Test>
     Public Sub Consultar_TraeTramosYMercancias()
-        Dim env = ServicioPrueba.Creado(BaseTemporal.Nueva(), BaseTemporal.ViajeDosTramos())
-        Dim r = ServicioPrueba.Cliente().Consultar(env.AldatorId.Value)
+        Dim viaje = BaseTemporal.ViajeDosTramos()
+        viaje.Tramos(1).Lineas(1).PesoKg = 800.5
+        Dim env = ServicioPrueba.Creado(BaseTemporal.Nueva(), viaje)
+        ' En un equipo con la coma como separador decimal.
+        Dim cultura = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+        Dim r As AldatorConsulta
+        Try
+            r = ServicioPrueba.Cliente().Consultar(env.AldatorId.Value)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
         Assert.IsTrue(r.Ok, r.Error)
         Assert.AreEqual(env.AldatorId, r.IdAldator)
         Assert.AreEqual(Date.Today.ToString("yyyy-MM-dd"), r.FechaTransporte)
@@ -64,7 +74,7 @@ Public Class PruebasAldator
         Assert.AreEqual("Lugo", r.Tramos(1).Destino)
         Assert.AreEqual("palés", r.Tramos(1).Lineas(0).Unidad)
         Assert.AreEqual(3.0, r.Tramos(1).Lineas(0).Cantidad.Value)
-        Assert.AreEqual(800.0, r.Tramos(1).Lineas(1).PesoKg.Value)
+        Assert.AreEqual(800.5, r.Tramos(1).Lineas(1).PesoKg.Value)
         Assert.AreEqual(3, r.Lineas.Count)
     End Sub
 
