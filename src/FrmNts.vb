@@ -71,8 +71,15 @@ Public Class FrmNts
         If Not _estado.Editable Then Return
         ' Validation throws on bad JSON before anything is stored, and Ejecutar reports it.
         ServicioNtsAccess.LeerDocumento(txtJson.Text)
+        Dim anterior = _estado.Cuerpo
         _estado.Cuerpo = txtJson.Text
-        _db.GuardarNts(_estado)
+        Try
+            _db.GuardarNts(_estado)
+        Catch
+            ' A failed write keeps the stored body, so the next close still asks about the edits.
+            _estado.Cuerpo = anterior
+            Throw
+        End Try
         lblEstado.Text = "Borrador guardado en Access."
     End Sub
 

@@ -125,6 +125,27 @@ Public Class PruebasNts
             Assert.AreEqual(guardado.Cuerpo, f.txtJson.Text)
             Assert.AreEqual("Enviar NTS", f.btnEnviar.Text)
             Assert.IsFalse(f.btnSustituir.Enabled)
+
+            ' Al cerrar con cambios se guardan, pero otra ventana guardó antes: la escritura falla,
+            ' la ventana sigue abierta y el siguiente cierre vuelve a preguntar.
+            f.Show()
+            f.txtJson.Text = guardado.Cuerpo & " "
+            db.GuardarNts(db.ObtenerNts(2))
+            Dim respuestas As New Queue(Of DialogResult)({DialogResult.Yes, DialogResult.OK, DialogResult.Cancel})
+            Using reloj As New Timer() With {.Interval = 200}
+                AddHandler reloj.Tick,
+                    Sub()
+                        ' Contesta cada mensaje: guardar, aceptar el error y cancelar el segundo cierre.
+                        For Each ventana As Form In Application.OpenForms
+                            If ventana.Modal AndAlso respuestas.Count > 0 Then ventana.DialogResult = respuestas.Dequeue() : Exit For
+                        Next
+                    End Sub
+                reloj.Start()
+                f.Close()
+                f.Close()
+            End Using
+            Assert.AreEqual(0, respuestas.Count)
+            Assert.IsTrue(f.Visible)
         End Using
     End Sub
 
