@@ -77,7 +77,7 @@ Public Class AccesoAccess
     End Sub
 
     Private Sub CrearFicheroVacio()
-        Dim u As Exception = Nothing
+        Dim ultimoError As Exception = Nothing
         For Each prov In ProveedoresPosibles
             Try
                 ' Creación del fichero vía ADOX (las tablas se crean después
@@ -97,7 +97,7 @@ Public Class AccesoAccess
                 _proveedor = prov
                 Return
             Catch ex As Exception
-                u = ex
+                ultimoError = ex
                 ' Si el fichero llegó a crearse pero algo falló después, se
                 ' borra para que el siguiente proveedor pueda intentarlo
                 ' limpiamente.
@@ -106,7 +106,7 @@ Public Class AccesoAccess
         Next
         ' GetBaseException is used because InvokeMember wraps the COM error in a
         ' TargetInvocationException.
-        Throw New Exception("No se pudo crear el fichero Access (ADOX/ACE de " & If(IntPtr.Size = 8, "64", "32") & " bits). Detalle: " & If(u IsNot Nothing, u.GetBaseException().Message, ""))
+        Throw New Exception("No se pudo crear el fichero Access (ADOX/ACE de " & If(IntPtr.Size = 8, "64", "32") & " bits). Detalle: " & If(ultimoError IsNot Nothing, ultimoError.GetBaseException().Message, ""))
     End Sub
 
     Private Sub CrearTablasSiFaltan()
@@ -299,16 +299,16 @@ Public Class AccesoAccess
 
     Public Function ObtenerEnvio(idEnvio As Integer) As Envio
         Using cn = AbrirConexion()
-            Dim env1 As Envio = Nothing
+            Dim env As Envio = Nothing
             Using cmd As New OleDbCommand("SELECT e.*, (SELECT COUNT(*) FROM EnvioTramo t WHERE t.IdEnvio=e.IdEnvio) AS NumeroTramos FROM Envio e WHERE e.IdEnvio = ?", cn)
                 cmd.Parameters.AddWithValue("?", idEnvio)
                 Using rd = cmd.ExecuteReader()
-                    If rd.Read() Then env1 = LeerEnvio(rd)
+                    If rd.Read() Then env = LeerEnvio(rd)
                 End Using
             End Using
             ' Nothing means there is no shipment with that id, and callers such as DuplicarEnvio
             ' check for it.
-            If env1 Is Nothing Then Return Nothing
+            If env Is Nothing Then Return Nothing
 
             Dim mapaTramos As New Dictionary(Of Integer, EnvioTramo)()
             Using cmd2 As New OleDbCommand("SELECT * FROM EnvioTramo WHERE IdEnvio = ? ORDER BY Orden, IdTramo", cn)
@@ -323,7 +323,7 @@ Public Class AccesoAccess
                             .Destino = GetStr(rd2, "Destino"),
                             .Referencia = GetStr(rd2, "Referencia"),
                             .Observaciones = GetStr(rd2, "Observaciones")}
-                        env1.Tramos.Add(t)
+                        env.Tramos.Add(t)
                         ' Assigning through the indexer rather than calling Add means a repeated
                         ' IdTramo cannot throw.
                         mapaTramos(t.IdTramo) = t
@@ -333,7 +333,7 @@ Public Class AccesoAccess
 
             ' Un envio guardado por la version anterior puede no tener tramos
             ' reales. El resumen de cabecera lo conserva como un unico tramo.
-            If env1.Tramos.Count = 0 Then env1.Tramos.Add(New EnvioTramo() With {.IdEnvio = idEnvio, .Orden = 1, .Origen = env1.Origen, .Destino = env1.Destino})
+            If env.Tramos.Count = 0 Then env.Tramos.Add(New EnvioTramo() With {.IdEnvio = idEnvio, .Orden = 1, .Origen = env.Origen, .Destino = env.Destino})
 
             Using cmd3 As New OleDbCommand("SELECT * FROM EnvioLinea WHERE IdEnvio = ? ORDER BY IdTramo, Orden, IdLinea", cn)
                 cmd3.Parameters.AddWithValue("?", idEnvio)
@@ -351,16 +351,16 @@ Public Class AccesoAccess
                         Dim tramo As EnvioTramo = Nothing
                         ' A line whose IdTramo matches no loaded leg goes to the first leg. This
                         ' includes a NULL IdTramo, which GetInt reads as 0.
-                        If Not mapaTramos.TryGetValue(l.IdTramo, tramo) Then tramo = env1.Tramos(0)
+                        If Not mapaTramos.TryGetValue(l.IdTramo, tramo) Then tramo = env.Tramos(0)
                         tramo.Lineas.Add(l)
-                        ' Each line is added to both its leg and the flat env1.Lineas list.
+                        ' Each line is added to both its leg and the flat env.Lineas list.
                         ' PrepararResumen rebuilds the flat list when the shipment is saved, so
                         ' lines are never doubled.
-                        env1.Lineas.Add(l)
+                        env.Lineas.Add(l)
                     End While
                 End Using
             End Using
-            Return env1
+            Return env
         End Using
     End Function
 

@@ -211,9 +211,9 @@ Public Class AldatorApiClient
             Dim dict As Dictionary(Of String, Object) = DirectCast(_js.DeserializeObject(json), Dictionary(Of String, Object))
             h.Ok = ObtenerBool(dict, "ok")
             h.Error = ObtenerStr(dict, "error")
-            Dim idAldator2 = ObtenerIntN(dict, "idAldator")
+            Dim idRespuesta = ObtenerIntN(dict, "idAldator")
             ' IdAldator keeps the requested id unless the response carries one.
-            If idAldator2.HasValue Then h.IdAldator = idAldator2.Value
+            If idRespuesta.HasValue Then h.IdAldator = idRespuesta.Value
             h.NumVersionActual = ObtenerIntN(dict, "numVersionActual")
             If dict.ContainsKey("versiones") AndAlso TypeOf dict("versiones") Is Object() Then
                 For Each item As Dictionary(Of String, Object) In DirectCast(dict("versiones"), Object())

@@ -28,10 +28,10 @@ Public Class FrmConfig
         End If
         _db.SetConfig("ApiBaseUrl", txtUrl.Text.Trim())
         _db.SetConfig("ApiKey", txtApiKey.Text.Trim())
-        Dim k = txtOrigen.Text.Trim()
+        Dim origen = txtOrigen.Text.Trim()
         ' A blank origin stores the same default the constructor loads, so OrigenRegistro is never
         ' saved empty.
-        _db.SetConfig("OrigenRegistro", If(k = "", "APP_ESCRITORIO_ACCESS", k))
+        _db.SetConfig("OrigenRegistro", If(origen = "", "APP_ESCRITORIO_ACCESS", origen))
         ' Setting DialogResult closes the modal dialog, and the caller gets OK only after saving.
         DialogResult = DialogResult.OK
     End Sub

@@ -55,17 +55,17 @@ Public Class FrmPrincipal
 
     Private Sub Refrescar()
         dgv.Rows.Clear()
-        For Each en In _db.ListarEnvios()
-            Dim es = _db.ObtenerNts(en.IdEnvio)
+        For Each env In _db.ListarEnvios()
+            Dim nts = _db.ObtenerNts(env.IdEnvio)
             ' The cell order must match the designer columns: Id, Cargador, Ruta, Fecha, AldatorId,
             ' Version, Url, then the added Formato. Only multi-leg shipments get a prefix, e.g. 3
             ' legs gives "[3 tramos] A → B".
-            dgv.Rows.Add(en.IdEnvio, en.CargadorNombre, If(en.NumeroTramos > 1, "[" & en.NumeroTramos & " tramos] ", "") & en.Origen & " → " & en.Destino,
-                          If(en.FechaTransporte.HasValue, en.FechaTransporte.Value.ToString("dd/MM/yyyy"), "(futuro)"),
-                          If(en.AldatorId.HasValue, en.AldatorId.Value.ToString(), ""),
-                          If(en.AldatorVersion.HasValue, "v" & en.AldatorVersion.Value.ToString(), ""),
-                          If(es.DocId <> "", es.UrlDocumento, en.AldatorUrlEdicion),
-                          If(en.EnviadoAAldator, "Habitual", If(es.Vinculado, If(es.Pendiente, "NTS pendiente", "NTS"), If(es.Cuerpo <> "", "Borrador NTS", "Habitual"))))
+            dgv.Rows.Add(env.IdEnvio, env.CargadorNombre, If(env.NumeroTramos > 1, "[" & env.NumeroTramos & " tramos] ", "") & env.Origen & " → " & env.Destino,
+                          If(env.FechaTransporte.HasValue, env.FechaTransporte.Value.ToString("dd/MM/yyyy"), "(futuro)"),
+                          If(env.AldatorId.HasValue, env.AldatorId.Value.ToString(), ""),
+                          If(env.AldatorVersion.HasValue, "v" & env.AldatorVersion.Value.ToString(), ""),
+                          If(nts.DocId <> "", nts.UrlDocumento, env.AldatorUrlEdicion),
+                          If(env.EnviadoAAldator, "Habitual", If(nts.Vinculado, If(nts.Pendiente, "NTS pendiente", "NTS"), If(nts.Cuerpo <> "", "Borrador NTS", "Habitual"))))
         Next
     End Sub
 
@@ -200,8 +200,8 @@ Public Class FrmPrincipal
                               If r.Ok Then
                                   _db.GuardarIntegracion(id, r.IdAldator, r.Token, r.UrlDocumento, r.UrlEdicion, r.EstadoCumplimentacion, r.FechaFinalizacion, r.NumVersion)
                                   Refrescar()
-                                  Dim tv = If(r.NumVersion.HasValue, "v" & r.NumVersion.Value.ToString(), "sin versión")
-                                  Estado("Creado en ALDATOR: idAldator " & If(r.IdAldator.HasValue, r.IdAldator.Value.ToString(), "?") & " · " & tv &
+                                  Dim textoVersion = If(r.NumVersion.HasValue, "v" & r.NumVersion.Value.ToString(), "sin versión")
+                                  Estado("Creado en ALDATOR: idAldator " & If(r.IdAldator.HasValue, r.IdAldator.Value.ToString(), "?") & " · " & textoVersion &
                                          If(r.Pdf, " · PDF generado", " · SIN PDF (viaje futuro: falta la fecha de viaje)"))
                               Else
                                   MostrarError("crear", r.Error, r.RawJson)
@@ -222,8 +222,8 @@ Public Class FrmPrincipal
                               If r.Ok Then
                                   _db.GuardarIntegracion(id, r.IdAldator, r.Token, r.UrlDocumento, r.UrlEdicion, r.EstadoCumplimentacion, r.FechaFinalizacion, r.NumVersion)
                                   Refrescar()
-                                  Dim tv = If(r.NumVersion.HasValue, "nueva versión v" & r.NumVersion.Value.ToString(), "sin versión (viaje futuro)")
-                                  Estado("Actualizado en ALDATOR: idAldator " & env.AldatorId.Value & " · " & tv)
+                                  Dim textoVersion = If(r.NumVersion.HasValue, "nueva versión v" & r.NumVersion.Value.ToString(), "sin versión (viaje futuro)")
+                                  Estado("Actualizado en ALDATOR: idAldator " & env.AldatorId.Value & " · " & textoVersion)
                               Else
                                   MostrarError("actualizar", r.Error, r.RawJson)
                               End If

@@ -144,7 +144,7 @@ Public Class FrmServidor
             For Each it In r.Items
                 ' Estados del AldaTor (solo informativos en el listado): Anulado /
                 ' Terminado / Albaranado.
-                Dim causa As String = (If(it.NumeroEnvios > 1, "[" & it.NumeroEnvios & " tramos] ", "")) & it.Origen & " → " & it.Destino
+                Dim ruta As String = (If(it.NumeroEnvios > 1, "[" & it.NumeroEnvios & " tramos] ", "")) & it.Origen & " → " & it.Destino
                 Dim estado As String = DescribirEstado(it)
                 Dim fila As Integer = dgv.Rows.Add(
                     it.IdAldator,
@@ -153,7 +153,7 @@ Public Class FrmServidor
                     it.FechaRegistro,
                     If(String.IsNullOrEmpty(it.FechaTransporte), "(futuro)", it.FechaTransporte),
                     it.CargadorNombre,
-                    causa,
+                    ruta,
                     it.Mercancia,
                     If(it.NumVersion.HasValue, "v" & it.NumVersion.Value.ToString(), ""),
                     estado,

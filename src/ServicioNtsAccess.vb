@@ -108,17 +108,17 @@ Public Class ServicioNtsAccess
         Return Representar(LeerDocumento(json), 0)
     End Function
 
-    Private Shared Function Representar(value As Object, nivel As Integer) As String
+    Private Shared Function Representar(valor As Object, nivel As Integer) As String
         Dim pad = New String(" "c, nivel * 2), partes As New List(Of String)
-        If TypeOf value Is Dictionary(Of String, Object) Then
+        If TypeOf valor Is Dictionary(Of String, Object) Then
             ' Keys are serialized so quotes and escapes stay valid JSON. Each level indents by
             ' two more spaces.
-            For Each par In DirectCast(value, Dictionary(Of String, Object)) : partes.Add(pad & "  " & Js.Serialize(par.Key) & ": " & Representar(par.Value, nivel + 1)) : Next
+            For Each par In DirectCast(valor, Dictionary(Of String, Object)) : partes.Add(pad & "  " & Js.Serialize(par.Key) & ": " & Representar(par.Value, nivel + 1)) : Next
             Return If(partes.Count = 0, "{}", "{" & vbCrLf & String.Join("," & vbCrLf, partes) & vbCrLf & pad & "}")
-        ElseIf TypeOf value Is Object() Then
-            For Each item In DirectCast(value, Object()) : partes.Add(pad & "  " & Representar(item, nivel + 1)) : Next
+        ElseIf TypeOf valor Is Object() Then
+            For Each item In DirectCast(valor, Object()) : partes.Add(pad & "  " & Representar(item, nivel + 1)) : Next
             Return If(partes.Count = 0, "[]", "[" & vbCrLf & String.Join("," & vbCrLf, partes) & vbCrLf & pad & "]")
         End If
-        Return Js.Serialize(value)
+        Return Js.Serialize(valor)
     End Function
 End Class
