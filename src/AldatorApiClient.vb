@@ -592,9 +592,9 @@ Public Class AldatorApiClient
             Dim v As Integer
             ' The value is parsed from its text. A non-integer or non-numeric value gives Nothing
             ' instead of throwing.
-            If Integer.TryParse(d(k).ToString(), v) Then Return CType(v, Integer?)
+            If Integer.TryParse(d(k).ToString(), v) Then Return v
         End If
-        Return CType(Nothing, Integer?)
+        Return Nothing
     End Function
 
     Private Shared Function ObtenerDblN(d As Dictionary(Of String, Object), k As String) As Double?
@@ -603,9 +603,9 @@ Public Class AldatorApiClient
             ' An unparseable value gives Nothing. The number is written as text in the invariant
             ' culture, the same one it is parsed with.
             If Double.TryParse(Convert.ToString(d(k), Globalization.CultureInfo.InvariantCulture), Globalization.NumberStyles.Any,
-                               Globalization.CultureInfo.InvariantCulture, v) Then Return CType(v, Double?)
+                               Globalization.CultureInfo.InvariantCulture, v) Then Return v
         End If
-        Return CType(Nothing, Double?)
+        Return Nothing
     End Function
 
 End Class

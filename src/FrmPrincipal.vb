@@ -1,6 +1,5 @@
 Imports System.Drawing.Drawing2D
 Imports System.Text
-Imports System.Runtime.CompilerServices
 
 Public Class FrmPrincipal
     Private ReadOnly _db As AccesoAccess
